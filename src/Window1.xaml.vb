@@ -39,7 +39,12 @@ Public Class MainWindow
             Dim filePaths As String() = CType(e.Data.GetData(System.Windows.DataFormats.FileDrop), String())
             For Each filePath As String In filePaths
                 Dim FI As New FileInfo(filePath)
-                test1(FI.FullName)
+                Try
+                    test1(FI.FullName)
+                Catch ex As Exception
+                    System.Windows.MessageBox.Show("Could not load " & filePath & ": " & ex.Message)
+                    Continue For
+                End Try
                 saveImage2()
             Next
             System.Windows.MessageBox.Show("Resize done")
@@ -118,6 +123,7 @@ Public Class MainWindow
         Dim infoGIF As ImageCodecInfo = GetEncoderInfo("image/gif")
         Dim infoPNG As ImageCodecInfo = GetEncoderInfo("image/png")
         Dim original As System.Drawing.Bitmap = Nothing
+        Dim thumb As System.Drawing.Image = Nothing
         Dim FullImageName As String = String.Empty
         Try
 
@@ -138,7 +144,6 @@ Public Class MainWindow
             Dim ratio As Double
             Dim newWidth As Integer
             Dim newHeight As Integer
-            Dim thumb As System.Drawing.Image = Nothing
 
             ' A zero width or height means that side is unconstrained. Cropping needs both sides,
             ' so it falls back to plain resizing.
@@ -175,7 +180,9 @@ Public Class MainWindow
                 smallThumbCropArea.X = 0
                 smallThumbCropArea.Y = 0
 
-                thumb = doTheCropResize(thumb, intMaxWidth, intMaxHeight, smallThumbCropArea)
+                Dim scaled As System.Drawing.Image = thumb
+                thumb = doTheCropResize(scaled, intMaxWidth, intMaxHeight, smallThumbCropArea)
+                scaled.Dispose()
             End If
 
             ' The output format follows the source extension. The same quality parameter is passed
@@ -191,11 +198,11 @@ Public Class MainWindow
                     thumb.Save(FullImageName, infoPNG, eps)
             End Select
 
-            original.Dispose()
-            thumb.Dispose()
-
         Catch ex As Exception
-            'whatever, there was probably an error creating the thumbnail
+            System.Windows.MessageBox.Show("Could not resize " & sName & ": " & ex.Message)
+        Finally
+            If original IsNot Nothing Then original.Dispose()
+            If thumb IsNot Nothing Then thumb.Dispose()
         End Try
     End Sub
     Private Function GetEncoderInfo(ByVal mimeType As String) As ImageCodecInfo
