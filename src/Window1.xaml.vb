@@ -11,7 +11,7 @@ Public Class MainWindow
     Public largeThumbY As Integer = 200
     Public appPath As String = System.Windows.Forms.Application.StartupPath
 
-    Private Sub test1(Optional iSource As String = "")
+    Private Sub showImage(Optional iSource As String = "")
         ' With no path given, the built-in drag-here picture is shown.
         If iSource = "" Then iSource = "pack://application:,,,/MyPicResizer;component/Resources/draghere.jpg"
 
@@ -40,23 +40,23 @@ Public Class MainWindow
             For Each filePath As String In filePaths
                 Dim FI As New FileInfo(filePath)
                 Try
-                    test1(FI.FullName)
+                    showImage(FI.FullName)
                 Catch ex As Exception
                     System.Windows.MessageBox.Show("Could not load " & filePath & ": " & ex.Message)
                     Continue For
                 End Try
-                saveImage2()
+                saveImage()
             Next
             System.Windows.MessageBox.Show("Resize done")
         End If
     End Sub
 
     Private Sub Button1_Click(ByVal sender As System.Object, ByVal e As System.Windows.RoutedEventArgs)
-        test1("")
+        showImage("")
     End Sub
-    Private Sub saveImage2()
+    Private Sub saveImage()
 
-        ' The source path is read back from the displayed image, so test1 must load each file
+        ' The source path is read back from the displayed image, so showImage must load each file
         ' before this runs.
         Dim bitmapBeingUsed As BitmapImage = CType(Me.Image1.Source, BitmapImage)
         Dim imageFile As New FileInfo(bitmapBeingUsed.UriSource.OriginalString)
@@ -69,7 +69,7 @@ Public Class MainWindow
         Dim bitmap As BitmapImage = New BitmapImage()
         ' Starts with an empty bitmap, then shows the placeholder picture.
         Me.Image1.Source = bitmap
-        test1()
+        showImage()
     End Sub
 
     'used for the thumbnail code
