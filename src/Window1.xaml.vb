@@ -107,9 +107,8 @@ Public Class MainWindow
     Private Sub createThumbImages(ByVal sName As String, sizeX As Integer, sizeY As Integer)
         Dim smallThumbCropArea As System.Drawing.Rectangle
 
-        ' This is a file-name prefix, not a folder. For example, 200x0 and Photo.JPG give
-        ' thumb_200x0_Photo.jpg.
-        Dim folderName As String = "thumb_" & sizeX & "x" & sizeY & "_"
+        ' For example, 200x0 and Photo.JPG give thumb_200x0_Photo.jpg.
+        Dim filePrefix As String = "thumb_" & sizeX & "x" & sizeY & "_"
         Dim intMaxWidth As Integer = sizeX
         Dim intMaxHeight As Integer = sizeY
         Dim imagePath As System.IO.FileInfo = New System.IO.FileInfo(sName)
@@ -137,7 +136,7 @@ Public Class MainWindow
 
             original = System.Drawing.Image.FromFile(sName.ToString())
 
-            FullImageName = destPath & "\" & folderName & System.IO.Path.GetFileNameWithoutExtension(sName.ToString()) & System.IO.Path.GetExtension(sName).ToLower()
+            FullImageName = destPath & "\" & filePrefix & System.IO.Path.GetFileNameWithoutExtension(sName.ToString()) & System.IO.Path.GetExtension(sName).ToLower()
 
             Dim ratioX As Double = CDbl(intMaxWidth) / CDbl(original.Width)
             Dim ratioY As Double = CDbl(intMaxHeight) / CDbl(original.Height)
