@@ -15,17 +15,13 @@ Public Class MainWindow
         ' With no path given, the built-in drag-here picture is shown.
         If iSource = "" Then iSource = "pack://application:,,,/MyPicResizer;component/Resources/draghere.jpg"
 
-        Dim tImage As New System.Windows.Controls.Image()
-        tImage.Width = 250
-
         Dim bitmap As BitmapImage = New BitmapImage()
         bitmap.BeginInit()
         bitmap.UriSource = New Uri(iSource)
         ' This only shrinks the preview. createThumbImages reloads the full file from its path.
         bitmap.DecodePixelWidth = 250
         bitmap.EndInit()
-        tImage.Source = bitmap
-        Me.Image1.Source = tImage.Source
+        Me.Image1.Source = bitmap
     End Sub
 
     Sub image1drop(ByVal sender As Object, ByVal e As System.Windows.DragEventArgs) Handles Image1.Drop
@@ -59,7 +55,6 @@ Public Class MainWindow
         ' The source path is read back from the displayed image, so showImage must load each file
         ' before this runs.
         Dim bitmapBeingUsed As BitmapImage = CType(Me.Image1.Source, BitmapImage)
-        Dim imageFile As New FileInfo(bitmapBeingUsed.UriSource.OriginalString)
 
         createThumbImages(bitmapBeingUsed.UriSource.OriginalString, My.Settings.MaxWidth, My.Settings.MaxHeight)
     End Sub
@@ -111,8 +106,6 @@ Public Class MainWindow
         Dim filePrefix As String = "thumb_" & sizeX & "x" & sizeY & "_"
         Dim intMaxWidth As Integer = sizeX
         Dim intMaxHeight As Integer = sizeY
-        Dim imagePath As System.IO.FileInfo = New System.IO.FileInfo(sName)
-        Dim appPath As String = imagePath.DirectoryName
         Dim destPath As String = My.Settings.DestinationFolder
         Dim eps As EncoderParameters
         eps = New EncoderParameters(1)
@@ -134,12 +127,12 @@ Public Class MainWindow
                     Return
             End Select
 
-            original = System.Drawing.Image.FromFile(sName.ToString())
+            original = System.Drawing.Image.FromFile(sName)
 
-            FullImageName = destPath & "\" & filePrefix & System.IO.Path.GetFileNameWithoutExtension(sName.ToString()) & System.IO.Path.GetExtension(sName).ToLower()
+            FullImageName = destPath & "\" & filePrefix & System.IO.Path.GetFileNameWithoutExtension(sName) & System.IO.Path.GetExtension(sName).ToLower()
 
-            Dim ratioX As Double = CDbl(intMaxWidth) / CDbl(original.Width)
-            Dim ratioY As Double = CDbl(intMaxHeight) / CDbl(original.Height)
+            Dim ratioX As Double = intMaxWidth / original.Width
+            Dim ratioY As Double = intMaxHeight / original.Height
             Dim ratio As Double
             Dim newWidth As Integer
             Dim newHeight As Integer
